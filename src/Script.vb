@@ -1,5 +1,7 @@
 Partial Public Class Script : Implements IEnumerable(Of String)
 
+    Public Property TextLines As New List(Of String)
+
     ''' <summary>
     ''' Reads TextLines by index while iterating, so it reflects the list's current contents.
     ''' </summary>
