@@ -1,5 +1,5 @@
 Module Program
     Sub Main(Args As String())
-        PLAS.Kernel.Kernel.Run(Args(0)).Save(Args(1))
+        Call PLAS.Kernel.Kernel.Run(Args(0)).Save(Args(1))
     End Sub
 End Module

@@ -4,7 +4,7 @@ Namespace Global.Microsoft.VisualBasic.DataVisualization.Csv
     Public Class File : Inherits List(Of String())
 
         Public Sub Save(Path As String)
-            IO.File.WriteAllLines(Path, From Row In Me Select String.Join(",", Row))
+            Call IO.File.WriteAllLines(Path, From Row In Me Select String.Join(",", Row))
         End Sub
     End Class
 End Namespace

@@ -7,15 +7,15 @@ Namespace Kernel
 
         Public Sub [Set](Kernel As Kernel)
             Me.Kernel = Kernel
-            Data.Add({"Time"}.Concat(From v In Kernel.Vars Select v.Name).ToArray())
+            Call Data.Add({"Time"}.Concat(From v In Kernel.Vars Select v.Name).ToArray())
         End Sub
 
         Public Sub Tick()
-            Data.Add({CStr(Kernel.RtTime)}.Concat(From v In Kernel.Vars Select CStr(v.Value)).ToArray())
+            Call Data.Add({CStr(Kernel.RtTime)}.Concat(From v In Kernel.Vars Select CStr(v.Value)).ToArray())
         End Sub
 
         Public Sub Save(Path As String)
-            Data.Save(Path)
+            Call Data.Save(Path)
         End Sub
 
         Public Shared Function [Get](DataAcquisition As DataAcquisition) As File
